@@ -134,6 +134,22 @@ Module modBohunDataSampling
     End Function
 
     ''' <summary>
+    ''' clsCalculate gives the visit's header line and code lines, and stringToType stores them on
+    ''' a fresh header. Returns False and stores nothing when the lines cannot be parsed.
+    ''' </summary>
+    Private Function jinryoCalculate(ByVal jrR As clsCalculateStructure.jrRecord,
+                                     Optional ByVal Hanbang As Boolean = False) As Boolean
+        Dim iClass = DllReflection("pelnodexCalculate.dll", "clsCalculate")
+        Dim hlLine As String = ""
+        Dim hjLine As String = ""
+        Call iClass.jrCalculate(jrR, Hanbang, hlLine, hjLine)
+
+        Dim hlR As New hcsListRecord
+        hlR.Initialize()
+        Return stringToType(hlR, jrR, hlLine, hjLine)
+    End Function
+
+    ''' <summary>
     ''' Nothing is written when the header or line text cannot be parsed.
     ''' </summary>
     Private Function stringToType(ByRef hlR As hcsListRecord,
