@@ -261,8 +261,8 @@ Module modBohunDataSampling
                           ByVal hlLine As String,
                           ByVal hjLIne As String) As Boolean
         If Trim(hlLine) = "" Then Return False
-        Dim hjlArray() As String = Split(hlLine, vbTab)
-        If UBound(hjlArray) < 3 Then Return False
+        Dim hlArray() As String = Split(hlLine, vbTab)
+        If UBound(hlArray) < 3 Then Return False
 
         hlR.jrAuto = jrR.Auto
         hlR.insOrgMrk = WKSREC(jrR.Saup).Yoyangno
@@ -297,7 +297,7 @@ Module modBohunDataSampling
                 End Select
         End Select
 
-        hlR.deptCd = hjlArray(1)
+        hlR.deptCd = hlArray(1)
         If Trim(hlR.deptCd) = "" Then hlR.deptCd = jrR.skKwamok
         If Trim(jrR.Weibgu) = "1" Then
             hlR.medCls = "01"
@@ -305,7 +305,7 @@ Module modBohunDataSampling
             hlR.medCls = "02"
         End If
 
-        hlR.disCd = hjlArray(0)
+        hlR.disCd = hlArray(0)
         If Trim(hlR.disCd) = "" Then hlR.disCd = jrR.skCode
         hlR.medFromDate = jrR.Ymd
         ' "01" is appended to the visit time, so Time "0930" becomes "093001".
@@ -314,9 +314,9 @@ Module modBohunDataSampling
         hlR.medTotalDate = ""
         ' medTotalDate is kept only when medCls is "01", which happens only when Weibgu is "1";
         ' otherwise it is stored empty.
-        If Trim(hlR.medCls) = "01" Then hlR.medTotalDate = hjlArray(2)
+        If Trim(hlR.medCls) = "01" Then hlR.medTotalDate = hlArray(2)
         ' Val gives 0 for a blank or non-numeric field.
-        hlR.medTotalDays = Val(hjlArray(3))
+        hlR.medTotalDays = Val(hlArray(3))
         If Not hjLineToType(hlR, hjLIne) Then Return False
 
         Return True
