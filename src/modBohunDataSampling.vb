@@ -155,8 +155,8 @@ Module modBohunDataSampling
     Private Function stringToType(ByRef hlR As hcsListRecord,
                           ByVal jrR As clsCalculateStructure.jrRecord,
                           ByVal hlLine As String,
-                          ByVal hjLIne As String) As Boolean
-        If Not hlLineToType(hlR, jrR, hlLine, hjLIne) Then Return False
+                          ByVal hjLine As String) As Boolean
+        If Not hlLineToType(hlR, jrR, hlLine, hjLine) Then Return False
         Call hclTableInsert(hlR)
         Return True
     End Function
@@ -253,13 +253,13 @@ Module modBohunDataSampling
     ''' <summary>
     ''' hlLine is tab-separated with at least four fields: disease code, department, total date and
     ''' total days. A blank disease code or department falls back to the visit's own value. Fewer
-    ''' than four fields returns False before hlR is touched; an empty hjLIne returns False with hlR
+    ''' than four fields returns False before hlR is touched; an empty hjLine returns False with hlR
     ''' already partly filled.
     ''' </summary>
     Private Function hlLineToType(ByRef hlR As hcsListRecord,
                           ByVal jrR As clsCalculateStructure.jrRecord,
                           ByVal hlLine As String,
-                          ByVal hjLIne As String) As Boolean
+                          ByVal hjLine As String) As Boolean
         If Trim(hlLine) = "" Then Return False
         Dim hlArray() As String = Split(hlLine, vbTab)
         If UBound(hlArray) < 3 Then Return False
@@ -317,24 +317,24 @@ Module modBohunDataSampling
         If Trim(hlR.medCls) = "01" Then hlR.medTotalDate = hlArray(2)
         ' Val gives 0 for a blank or non-numeric field.
         hlR.medTotalDays = Val(hlArray(3))
-        If Not hjLineToType(hlR, hjLIne) Then Return False
+        If Not hjLineToType(hlR, hjLine) Then Return False
 
         Return True
     End Function
 
     ''' <summary>
-    ''' hjLIne holds one line per vbCrLf, and each line needs at least 16 tab-separated fields
-    ''' (index 0 to 15), or hjLineToTypeSub throws. An empty hjLIne returns False and leaves the
+    ''' hjLine holds one line per vbCrLf, and each line needs at least 16 tab-separated fields
+    ''' (index 0 to 15), or hjLineToTypeSub throws. An empty hjLine returns False and leaves the
     ''' line arrays as they were.
     ''' </summary>
-    Private Function hjLineToType(ByRef hlR As hcsListRecord, ByVal hjLIne As String) As Boolean
-        If Trim(hjLIne) = "" Then Return False
+    Private Function hjLineToType(ByRef hlR As hcsListRecord, ByVal hjLine As String) As Boolean
+        If Trim(hjLine) = "" Then Return False
         ' The arrays are reset so parsing again replaces earlier lines instead of appending to
         ' them.
         ReDim hlR.hjlR(0)
         ReDim hlR.holR(0)
 
-        Dim hjLArray() As String = Split(hjLIne, vbCrLf)
+        Dim hjLArray() As String = Split(hjLine, vbCrLf)
         Dim cR As codeListRecord
         For i As Long = 0 To UBound(hjLArray)
             cR = hjLineToTypeSub(hjLArray(i))
